@@ -6,6 +6,15 @@ Public Class frmMain
         AddHandler Me.Load, AddressOf frmMain_Load
     End Sub
 
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' Started as: core.exe <current release> <new release> <website>
+        Dim args = My.Application.CommandLineArgs
+        Me.info = String.Join(" ", args)
+        If args.Count > 0 Then Label2.Text &= " " & args(0)
+        If args.Count > 1 Then Label1.Text &= " " & args(1)
+        If args.Count > 2 Then lblWebsite.Text = args(2)
+    End Sub
+
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
         Me.Close()
     End Sub
