@@ -397,7 +397,7 @@ Public Class ImageMergePreview
 	''' </summary>
 	Private Shared Sub OnPropertyChanged(ByVal obj As DependencyObject, ByVal args As DependencyPropertyChangedEventArgs)
 		If args.NewValue <> String.Empty Then
-			CType(obj, ImageMergePreview).InfoImageSource = GARDARIALibrary.STImage.LoadImage(args.NewValue, False, True)
+			CType(obj, ImageMergePreview).InfoImageSource = STICLibrary.STImage.LoadImage(args.NewValue, False, True)
 		End If
 	End Sub
 
@@ -537,7 +537,7 @@ Public Class ImageMergePreview
 		' No file exists when the base image had no source and ExportImage returned early.
 		If System.IO.File.Exists(s) Then
 			Dim dlg As New FullScreenPreview
-			dlg.loadFile(s)
+			dlg.setSource(s)
 			dlg.Owner = Windows.Window.GetWindow(Me)
 			dlg.ShowDialog()
 			' ShowDialog blocks until the preview closes, so the file is removed only after it has

@@ -123,6 +123,25 @@ Public Class ImagePreview
     End Property
 
 
+    ''' <summary>
+    ''' ImageFullScreen: whether the preview offers its full-screen view.
+    ''' </summary>
+    Public Shared ReadOnly InfoImageFullScreenProperty As _
+            DependencyProperty = DependencyProperty.Register("ImageFullScreen", _
+            GetType(Boolean), GetType(ImagePreview), _
+            New FrameworkPropertyMetadata(True))
+    <Category("Common Properties"), _
+    Description("ImageFullScreen"), DisplayName("ImageFullScreen")> _
+    Public Property InfoImageFullScreen() As Boolean
+        Get
+            Return Me.GetValue(ImagePreview.InfoImageFullScreenProperty)
+        End Get
+        Set(ByVal value As Boolean)
+            Me.SetValue(ImagePreview.InfoImageFullScreenProperty, value)
+        End Set
+    End Property
+
+
 #End Region
 
 
@@ -149,16 +168,16 @@ Public Class ImagePreview
 
     Private Sub ShowFullScreen(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
-        If File.Exists(Me.InfoFile) Then
+        If System.IO.File.Exists(Me.InfoFile) Then
             Dim fs As New FullScreenPreview
-            fs.PreviewFile(Me.InfoFile)
+            fs.setSource(Me.InfoFile)
             ' Owner is set before ShowDialog so the modal window stays above the window hosting
             ' this control.
             fs.Owner = Window.GetWindow(Me)
             fs.ShowDialog()
         ElseIf Me.InfoFile IsNot Nothing AndAlso Me.InfoFile.StartsWith("http://") Then
             Dim fs As New FullScreenPreview
-            fs.PreviewFile(Me.InfoFile)
+            fs.setSource(Me.InfoFile)
             fs.Owner = Window.GetWindow(Me)
             fs.ShowDialog()
         End If

@@ -1,4 +1,4 @@
-Imports GARDARIALibrary
+Imports STICLibrary
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media

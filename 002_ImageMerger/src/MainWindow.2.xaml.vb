@@ -17,28 +17,6 @@ Partial Public Class MainWindow
     ''' Both icFileItems2 and icFileItems3 use this same binding, so both lists show Data.
     ''' </summary>
     Public dataBinding As Binding
-    Friend WithEvents btnStep3_Back As Button
-    Friend WithEvents cboPresetTypes As ComboBox
-    Friend WithEvents cboPresetSubType1 As ComboBox
-    Friend WithEvents grpSubType2 As StackPanel
-    Friend WithEvents cboPresetSubType2 As ComboBox
-    Friend WithEvents optMergeTemplateImage As RadioButton
-    Friend WithEvents optMergeCustomImage As RadioButton
-    Friend WithEvents txtTemplateCategory As TextBox
-    Friend WithEvents txtTemplateMetaName As TextBox
-    Friend WithEvents txtTemplateMetaDescription As TextBox
-    Friend WithEvents txtTemplateMetaHint As TextBox
-    Friend WithEvents txtTemplateMetaKeywords As TextBox
-    Friend WithEvents imgThumbnail As ImagePreview
-    Friend WithEvents chkTemplateIncludeMergeImage As CheckBox
-    Friend WithEvents chkTemplateShowMergeImage As CheckBox
-    Friend WithEvents chkTemplateShowInGallery As CheckBox
-    Friend WithEvents txtTemplateID As TextBox
-    Friend WithEvents icFileItems2 As ItemsControl
-    Friend WithEvents optOutputType As ComboBox
-    Friend WithEvents optOutputTemplate As ComboBox
-    Friend WithEvents groupRegister As Border
-    Friend WithEvents icFileItems3 As ItemsControl
 
     Private Sub BindMergeSettings()
         'Binding
@@ -277,7 +255,7 @@ Partial Public Class MainWindow
 
         For Each objFile As File In Data
             'Perform merge
-            MergeSettings.SourceImagePath = objFile.eq
+            MergeSettings.SourceImagePath = objFile.FullPath
             'Instead of base, use the gallery
             mergePreviewCtl.DrawComponent()
             ' The watermark flag is set before ExportImage, so every export follows the current
@@ -289,7 +267,7 @@ Partial Public Class MainWindow
             End If
             ' A file whose output path equals its source path is not exported, but it is still
             ' added to sNew and re-added to the list afterwards.
-            If objFile.eq <> objFile.OutputFile Then
+            If objFile.FullPath <> objFile.OutputFile Then
                 mergePreviewCtl.ExportImage(objFile.OutputFile)
             End If
             sNew.Add(objFile.OutputFile)
@@ -349,7 +327,7 @@ Partial Public Class MainWindow
         Next
 
         Data(selectedId).IsSelected() = True
-        imgImage.InfoFile = Data(selectedId).eq
+        imgImage.InfoFile = Data(selectedId).FullPath
     End Sub
     Dim sNew As ArrayList
     Private _cmdRun As Boolean
@@ -429,7 +407,7 @@ Partial Public Class MainWindow
                 objFile.IsSelected() = False
             Next
 
-            imgImage.InfoFile = Data(0).eq
+            imgImage.InfoFile = Data(0).FullPath
             Data(0).IsSelected() = True
 
         End If

@@ -24,8 +24,6 @@ Partial Public Class MainWindow
     Friend WithEvents step2b As System.Windows.Controls.Grid
 
     Friend WithEvents step2a As System.Windows.Controls.Grid
-    Friend WithEvents imgImage As ImagePreview
-    Friend WithEvents imgMerge As ImagePreview
     Friend WithEvents grpAdvanced As System.Windows.Controls.StackPanel
     Friend WithEvents cboAdvanced As System.Windows.Controls.ComboBox
     Friend WithEvents cboCanvasSize As System.Windows.Controls.ComboBox
@@ -35,7 +33,6 @@ Partial Public Class MainWindow
     Friend WithEvents txtCanvasHeight As System.Windows.Controls.TextBox
     Friend WithEvents cboCanvasHeight As System.Windows.Controls.ComboBox
     Friend WithEvents cboCanvasRelative As System.Windows.Controls.ComboBox
-    Friend WithEvents mergePreviewCtl As MergePreview
 
 #End Region
 
@@ -95,6 +92,13 @@ Partial Public Class MainWindow
         Catch ex As Exception
 
         End Try
+
+    End Sub
+
+    Private Sub GotoPage(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+
+        ' The address to open stands in the element's Tag.
+        Process.Start(CStr(CType(sender, FrameworkElement).Tag))
 
     End Sub
 

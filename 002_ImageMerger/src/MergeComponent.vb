@@ -5,7 +5,7 @@ Imports System.Windows.Media
 Imports System.Collections
 Imports System.Windows.Media.Effects
 Imports System.Windows.Media.Imaging
-Imports GARDARIALibrary
+Imports STICLibrary
 Imports System.ComponentModel
 
 Public Class MergeComponent
@@ -122,7 +122,7 @@ Public Class MergeComponent
         ' exists.
         System.IO.Directory.CreateDirectory(sFolder)
         ' File.Create overwrites an existing file.
-        Using fs As FileStream = File.Create(filename)
+        Using fs As FileStream = System.IO.File.Create(filename)
             encoder.Save(fs)
         End Using
     End Sub

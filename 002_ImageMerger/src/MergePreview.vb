@@ -5,7 +5,7 @@ Imports System.Resources
 Imports System.Windows.Data
 Imports System.ComponentModel
 
-Imports GARDARIALibrary
+Imports STICLibrary
 #End Region
 
 ''' <summary>
@@ -120,7 +120,7 @@ Public Class MergePreview
         sPreviewImage = sPreviewImage & ".bmp"
 
         'lets check is the utility is registered 
-        If GARDARIAApplicationLibrary.STRegistration_x_.IsRegistered = False Then
+        If STICApplicationLibrary.STRegistration_x_.IsRegistered = False Then
             InfoShowWatermark = True
         Else
             InfoShowWatermark = False
@@ -131,7 +131,7 @@ Public Class MergePreview
         'Now show the window
         If IO.File.Exists(sPreviewImage) = True Then
             Dim fsp As New FullScreenPreview
-            fsp.ShowImageFile(sPreviewImage)
+            fsp.setSource(sPreviewImage)
             fsp.Owner = Window.GetWindow(Me)
             fsp.ShowDialog()
             ' ShowDialog is modal, so the file is only deleted after the window closes.

@@ -54,6 +54,55 @@ Public Class clsLayer
         _LayerListIndex = sLayerListIndex
     End Sub
 
+    ' Codes of AreaAlignment (IsTopLeft ... IsBottomRight), the grid's cells from 1 to 9.
+    Public Enum AlignmentTypes
+        TopLeft = 1
+        TopCenter = 2
+        TopRight = 3
+        MidLeft = 4
+        Middle = 5
+        MidRight = 6
+        BottomLeft = 7
+        BottomCenter = 8
+        BottomRight = 9
+    End Enum
+
+    ' Codes of OpacityType: 0 is the simple opacity, the others expanded.
+    Public Enum OpacityTypes
+        Attr = 0
+        Linear = 1
+        Radial = 2
+    End Enum
+
+    ' Codes of ContentType: Line is text, Color a background; Text, Image and Widget are drawn
+    ' from the content image.
+    Public Enum ContentTypes
+        Text = 0
+        Line = 1
+        Color = 2
+        Image = 3
+        Widget = 4
+    End Enum
+
+    ' Codes of Area: Cover sizes a background and Custom a content layer by the custom size.
+    Public Enum AreaTypes
+        Left = 0
+        Cover = 1
+        Right = 2
+        LeftRight = 3
+        TopBottom = 4
+        Custom = 5
+    End Enum
+
+    ' Codes of AreaStretchType.
+    Public Enum ShapeTypes
+        Normal = 0
+        Fill = 1
+        Fit = 2
+        Repeat = 3
+        Exact = 4
+    End Enum
+
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
     Protected Overridable Sub OnPropertyChanged(ByVal PropertyName As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(PropertyName))
@@ -176,7 +225,7 @@ Public Class clsLayer
             ' the new path while the size and flag notifications fire.
             _ContentImagePath = value
             ' call ImageSource-Property to get infos about image source size
-            ContentImageSource = GARDARIALibrary.STImage.LoadImage(value, False, True)
+            ContentImageSource = STICLibrary.STImage.LoadImage(value, False, True)
             OnPropertyChanged("ContentImagePath")
         End Set
     End Property

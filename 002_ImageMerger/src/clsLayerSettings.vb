@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports GARDARIALibrary
+Imports STICLibrary
 
 Public Class clsLayerSettings
     Inherits AsyncObservableCollection(Of clsLayer)

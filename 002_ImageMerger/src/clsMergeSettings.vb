@@ -138,6 +138,89 @@ Public Class clsMergeSettings
     End Sub
 
     ''' <summary>
+    ''' The reverse of GenerateXML: reads the template's id, category, meta, thumb, settings and
+    ''' layers. Events are held back while it loads, and one LayersChanged is raised after.
+    ''' </summary>
+    Public Sub LoadXML(ByVal sXML As String)
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(sXML)
+        Dim root As Xml.XmlElement = doc.DocumentElement
+        _Update = False
+        Try
+            TemplateID = root.GetAttribute("id")
+            TemplateCategory = ReadXML(root, "category")
+            TemplateMetaName = ReadXML(root, "meta/Name")
+            TemplateMetaDescription = ReadXML(root, "meta/description")
+            TemplateMetaHint = ReadXML(root, "meta/hint")
+            TemplateMetaKeywords = ReadXML(root, "meta/keywords")
+            TemplateThumb = ReadXML(root, "thumb/TemplateThumb")
+            ' An embedded merge image is written to a file, whose path becomes the merge source.
+            Dim sB64 As String = ReadXML(root, "thumb/TemplateMergeSource/b64img")
+            If sB64 <> String.Empty Then
+                Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "merge_" & TemplateID & ".png")
+                IO.File.WriteAllBytes(sFile, Convert.FromBase64String(sB64))
+                TemplateMergeSource = sFile
+            Else
+                TemplateMergeSource = ReadXML(root, "thumb/TemplateMergeSource")
+            End If
+            TemplateIncludeMergeImage = CBool(ReadXML(root, "settings/includemergeimage"))
+            TemplateSettingsShowMergeImage = CBool(ReadXML(root, "settings/showmergeimage"))
+            TemplateSettingsShowInGallery = CBool(ReadXML(root, "settings/showingallery"))
+
+            Layers.Clear()
+            For Each node As Xml.XmlElement In root.SelectNodes("layers/layer")
+                Layers.AddLayer(ReadXML(node, "layername"))
+                Dim _lyr As clsLayer = Layers(Layers.Count - 1)
+                ' The type comes first, since the size rules of the other properties depend on it.
+                _lyr.LayerType = ReadXML(node, "layertype")
+                _lyr.LayerIndex = CInt(ReadXML(node, "layerindex"))
+                _lyr.ContentType = CInt(ReadXML(node, "ContentType"))
+                _lyr.ContentImagePath = ReadXML(node, "contentimagepath")
+                _lyr.ContentText = ReadXML(node, "contenttext")
+                _lyr.ContentColorStart = CType(Windows.Media.ColorConverter.ConvertFromString(ReadXML(node, "contentcolorstart")), Windows.Media.Color)
+                _lyr.ContentColorEnd = CType(Windows.Media.ColorConverter.ConvertFromString(ReadXML(node, "contentcolorend")), Windows.Media.Color)
+                _lyr.Area = CInt(ReadXML(node, "area"))
+                _lyr.AreaCustomWidth = ReadXML(node, "areacustomwidth")
+                _lyr.AreaCustomWidthType = CInt(ReadXML(node, "areacustomwidthtype"))
+                _lyr.AreaCustomHeight = ReadXML(node, "areacustomheight")
+                _lyr.AreaCustomHeightType = CInt(ReadXML(node, "areacustomheighttype"))
+                _lyr.AreaCustomRelativeTo = CInt(ReadXML(node, "areacustomrelativeto"))
+                _lyr.AreaStretchType = CInt(ReadXML(node, "areastretchtype"))
+                _lyr.AreaProportions = CBool(ReadXML(node, "areaproportions"))
+                _lyr.AreaAlignment = CInt(ReadXML(node, "areaalignment"))
+                ' Each margin's value comes before its type, since the value's setter may set the type.
+                _lyr.MarginLeft = ReadXML(node, "marginleft")
+                _lyr.MarginLeftType = CInt(ReadXML(node, "marginlefttype"))
+                _lyr.MarginRight = ReadXML(node, "marginright")
+                _lyr.MarginRightType = CInt(ReadXML(node, "marginrighttype"))
+                _lyr.MarginTop = ReadXML(node, "margintop")
+                _lyr.MarginTopType = CInt(ReadXML(node, "margintoptype"))
+                _lyr.MarginBottom = ReadXML(node, "marginbottom")
+                _lyr.MarginBottomType = CInt(ReadXML(node, "marginbottomtype"))
+                _lyr.OpacityType = CInt(ReadXML(node, "opacitytype"))
+                _lyr.OpacityStart = CInt(ReadXML(node, "opacitystart"))
+                _lyr.OpacityEnd = CInt(ReadXML(node, "opacityend"))
+                _lyr.OpacityStartX = CDbl(ReadXML(node, "opacitystartx"))
+                _lyr.OpacityStartY = CDbl(ReadXML(node, "opacitystarty"))
+                _lyr.OpacityEndX = CDbl(ReadXML(node, "opacityendx"))
+                _lyr.OpacityEndY = CDbl(ReadXML(node, "opacityendy"))
+                _lyr.Effect_Blur = CBool(ReadXML(node, "blur"))
+                _lyr.Effect_DropShadow = CBool(ReadXML(node, "dropshadow"))
+                _lyr.Show_LayerSource = CBool(ReadXML(node, "showlayersource"))
+            Next
+        Finally
+            _Update = True
+        End Try
+        RaiseEvent LayersChanged(Me, New PropertyChangedEventArgs("Layers"))
+    End Sub
+
+    Private Function ReadXML(ByVal node As Xml.XmlNode, ByVal sPath As String) As String
+        Dim found As Xml.XmlNode = node.SelectSingleNode(sPath)
+        If found Is Nothing Then Return String.Empty
+        Return found.InnerText
+    End Function
+
+    ''' <summary>
     ''' The value is wrapped as written, so FastXML("hint", "x") gives "&lt;hint&gt;x&lt;/hint&gt;".
     ''' A value of Nothing gives an empty element.
     ''' </summary>
