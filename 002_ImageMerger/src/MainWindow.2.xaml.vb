@@ -217,6 +217,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub LoadStep4(sender As Object, e As RoutedEventArgs)
+        ShowStep(Step4_Images)
+
         'Get data
         icFileItems2.SetBinding(ItemsControl.ItemsSourceProperty, dataBinding)
         icFileItems2.UpdateLayout()
@@ -241,6 +243,8 @@ Partial Public Class MainWindow
 
     End Sub
     Private Sub LoadStep5(sender As Object, e As RoutedEventArgs)
+        ShowStep(Step5_Complete)
+
 
         'Registration
         If STICApplicationLibrary.STRegistration_x_.IsRegistered() = False Then

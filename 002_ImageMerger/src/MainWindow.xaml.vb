@@ -17,22 +17,46 @@ Partial Public Class MainWindow
 
     Public WithEvents updateTimer As System.Windows.Threading.DispatcherTimer
 
-    Friend WithEvents cmdMenuOptions As System.Windows.Controls.Label
 
-    Friend WithEvents txtEmail As System.Windows.Controls.TextBox
+#End Region
 
-    Friend WithEvents step2b As System.Windows.Controls.Grid
+#Region " --| [ Constructor ] |--------------------------------------------------------------- "
 
-    Friend WithEvents step2a As System.Windows.Controls.Grid
-    Friend WithEvents grpAdvanced As System.Windows.Controls.StackPanel
-    Friend WithEvents cboAdvanced As System.Windows.Controls.ComboBox
-    Friend WithEvents cboCanvasSize As System.Windows.Controls.ComboBox
-    Friend WithEvents grpCustomSize As System.Windows.Controls.StackPanel
-    Friend WithEvents txtCanvasWidth As System.Windows.Controls.TextBox
-    Friend WithEvents cboCanvasWidth As System.Windows.Controls.ComboBox
-    Friend WithEvents txtCanvasHeight As System.Windows.Controls.TextBox
-    Friend WithEvents cboCanvasHeight As System.Windows.Controls.ComboBox
-    Friend WithEvents cboCanvasRelative As System.Windows.Controls.ComboBox
+    Public Sub New()
+
+        ' Data comes first: the output combos' SelectionChanged (SetOutputPaths) reads it while
+        ' InitializeComponent sets their first selection.
+        Data = FileList.GetList()
+        MergeSettings = New clsMergeSettings
+        MergeT_x_ = New CTemplate_x_
+        updateTimer = New System.Windows.Threading.DispatcherTimer
+        dataBinding = New Binding()
+        dataBinding.Source = Data
+
+        InitializeComponent()
+
+        AddHandler MergeSettings.LayersChanged, AddressOf LayersModified
+        AddHandler updateTimer.Tick, AddressOf updateTimer_Tick
+        ' The controls' templates are applied by the first layout pass, before Loaded; the steps
+        ' that are not shown are Hidden, not Collapsed, so theirs are applied too.
+        AddHandler Me.Loaded, AddressOf BindMergeSettings
+
+    End Sub
+
+    ''' <summary>
+    ''' Shows the grid of one step of the wizard and hides the others.
+    ''' </summary>
+    Private Sub ShowStep(ByVal stepGrid As Grid)
+
+        For Each g As Grid In New Grid() {Step1_Menu, Step2_Files, Step3_Settings, Step4_Images, Step5_Complete}
+            If g Is stepGrid Then
+                g.Visibility = Windows.Visibility.Visible
+            Else
+                g.Visibility = Windows.Visibility.Hidden
+            End If
+        Next
+
+    End Sub
 
 #End Region
 
@@ -119,7 +143,7 @@ Partial Public Class MainWindow
         If Data.Count > 0 Then
             ' The first entry's path is read before Data.Reset() and then passed to AddFile, so
             ' the value does not depend on Data after the reset.
-            Dim lFilePath As String = Data(0).Path
+            Dim lFilePath As String = Data(0).FullPath
 
             Data.Reset()
             imgImage.InfoFile = lFilePath
@@ -148,6 +172,8 @@ Partial Public Class MainWindow
 #Region " --| [ Step 2 ] |---------------------------------------------------------------- "
 
     Private Sub LoadStep2(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+
+        ShowStep(Step2_Files)
 
     End Sub
 
@@ -244,10 +270,10 @@ Partial Public Class MainWindow
             grpAdvanced.Children.Remove(ControlLayer)
         Next
 
-        ' Only "Merge" layers get a panel, in the order they appear in Layers; the child offset in
-        ' cboAdvancedChanged relies on that order.
+        ' Only "Content" layers, the ones MergeComponent draws, get a panel, in the order they
+        ' appear in Layers; the child offset in cboAdvancedChanged relies on that order.
         For Each CLayer In MergeSettings.Layers
-            If CLayer.LayerType = "Merge" Then
+            If CLayer.LayerType = "Content" Then
                 BindLayer(CLayer)
             End If
         Next
@@ -260,13 +286,13 @@ Partial Public Class MainWindow
 
             ' The canvas size controls always follow the first layer, not the layer picked in
             ' cboAdvanced.
-            lBinding = New Binding("InfoArea")
+            lBinding = New Binding("Area")
             lBinding.Source = MergeSettings.Layers(0)
             lBinding.Mode = BindingMode.TwoWay
 
             cboCanvasSize.SetBinding(ComboBox.SelectedIndexProperty, lBinding)
 
-            lBinding = New Binding("InfoAreaCustomWidth")
+            lBinding = New Binding("AreaCustomWidth")
             lBinding.Source = MergeSettings.Layers(0)
             ' PropertyChanged pushes every keystroke into the layer, where a TextBox would
             ' otherwise update only on losing focus.
@@ -275,26 +301,26 @@ Partial Public Class MainWindow
 
             txtCanvasWidth.SetBinding(TextBox.TextProperty, lBinding)
 
-            lBinding = New Binding("InfoAreaCustomWidthType")
+            lBinding = New Binding("AreaCustomWidthType")
             lBinding.Source = MergeSettings.Layers(0)
             lBinding.Mode = BindingMode.TwoWay
 
             cboCanvasWidth.SetBinding(ComboBox.SelectedIndexProperty, lBinding)
 
-            lBinding = New Binding("InfoAreaCustomHeight")
+            lBinding = New Binding("AreaCustomHeight")
             lBinding.Source = MergeSettings.Layers(0)
             lBinding.UpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged
             lBinding.Mode = BindingMode.TwoWay
 
             txtCanvasHeight.SetBinding(TextBox.TextProperty, lBinding)
 
-            lBinding = New Binding("InfoAreaCustomHeightType")
+            lBinding = New Binding("AreaCustomHeightType")
             lBinding.Source = MergeSettings.Layers(0)
             lBinding.Mode = BindingMode.TwoWay
 
             cboCanvasHeight.SetBinding(ComboBox.SelectedIndexProperty, lBinding)
 
-            lBinding = New Binding("InfoAreaCustomRelativeTo")
+            lBinding = New Binding("AreaCustomRelativeTo")
             lBinding.Source = MergeSettings.Layers(0)
             lBinding.Mode = BindingMode.TwoWay
 
@@ -337,7 +363,7 @@ Partial Public Class MainWindow
         LSettings.SetBinding(LayerSettings.InfoLayerNameProperty, lBinding)
 
         ' No mode is given here, so the direction comes from the property's own default.
-        lBinding = New Binding("ShowLayerSource")
+        lBinding = New Binding("Show_LayerSource")
         lBinding.Source = lClass
         LSettings.SetBinding(LayerSettings.InfoShowLayerSourceProperty, lBinding)
 
@@ -375,47 +401,47 @@ Partial Public Class MainWindow
 
         '-- AREA --
 
-        lBinding = New Binding("InfoArea")
+        lBinding = New Binding("Area")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaCustomWidth")
+        lBinding = New Binding("AreaCustomWidth")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomWidthProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaCustomWidthType")
+        lBinding = New Binding("AreaCustomWidthType")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomWidthTypeProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaCustomHeight")
+        lBinding = New Binding("AreaCustomHeight")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomHeightProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaCustomHeightType")
+        lBinding = New Binding("AreaCustomHeightType")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomHeightTypeProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaCustomRelativeTo")
+        lBinding = New Binding("AreaCustomRelativeTo")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomRelativeToProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaStretchType")
+        lBinding = New Binding("AreaStretchType")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaStretchTypeProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaProportions")
+        lBinding = New Binding("AreaProportions")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaProportionsProperty, lBinding)
 
-        lBinding = New Binding("InfoAreaAlignment")
+        lBinding = New Binding("AreaAlignment")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaAlignmentProperty, lBinding)
@@ -501,17 +527,17 @@ Partial Public Class MainWindow
 
         '-- EFFECTS --
 
-        lBinding = New Binding("EffectBlur")
+        lBinding = New Binding("Effect_Blur")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoEffectBlurProperty, lBinding)
 
-        lBinding = New Binding("EffectDropShadow")
+        lBinding = New Binding("Effect_DropShadow")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoEffectDropShadowProperty, lBinding)
 
-        lBinding = New Binding("EffectMoreBlur")
+        lBinding = New Binding("Effect_MoreBlur")
         lBinding.Source = lClass
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoEffectMoreBlurProperty, lBinding)
@@ -575,6 +601,8 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
+        ShowStep(Step3_Settings)
+
         ' The default template is loaded only when no layers exist yet, so layers the user already
         ' built are kept.
         If MergeSettings.Layers.Count < 1 Then
@@ -589,7 +617,7 @@ Partial Public Class MainWindow
 
         ' The first file becomes the preview source, through the SourceImagePath binding set up in
         ' LayersModified.
-        MergeSettings.SourceImagePath = Data(0).Path
+        MergeSettings.SourceImagePath = Data(0).FullPath
         mergePreviewCtl.InfoShowWatermark = False
 
     End Sub

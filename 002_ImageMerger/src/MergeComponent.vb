@@ -151,7 +151,7 @@ Public Class MergeComponent
             Case "AreaAlignment"
                 ' Questa proprietà viene applicata tramite posizionamento del grid dentro il canvas
                 Me.DrawAlignment(ll)
-            Case "AreaType", "AreaProportions", "AreaCustomWidth", "AreaCustomHeight", "AreaCustomWidthType", "AreaCustomHeightType", "AreaCustomRelativeTo", "ContentImageSource"
+            Case "Area", "AreaProportions", "AreaCustomWidth", "AreaCustomHeight", "AreaCustomWidthType", "AreaCustomHeightType", "AreaCustomRelativeTo", "ContentImageSource"
                 ' Queste proprietà impostano la dimensione del grid dentro il canvas
                 Me.DrawAllSize()
                 Me.DrawLayer(ll)
