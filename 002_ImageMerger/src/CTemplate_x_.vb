@@ -66,29 +66,28 @@ Public Class CTemplate_x_
         If Not an.ContainsKey(sType) Then an(sType) = New Hashtable
         Dim subTypes As Hashtable = CType(an(sType), Hashtable)
         If Not subTypes.ContainsKey(sSubType) Then subTypes(sSubType) = New Hashtable
-        Dim sName As String = sType + n.bn(532305725) + sSubType
-        If sSubType2 <> String.Empty Then
-            CType(subTypes(sSubType), Hashtable)(sSubType2) = sID
-            sName += n.bn(532305725) + sSubType2
-        End If
-        ao(sName) = sID
+        If sSubType2 <> String.Empty Then CType(subTypes(sSubType), Hashtable)(sSubType2) = sID
+        ao(TemplateName(sType, sSubType, sSubType2)) = sID
         al(sID) = sXML
         levels(sID) = New String() {sType, sSubType, sSubType2}
     End Sub
+
+    ''' <summary>The combo levels joined by n.bn(532305725), as MainWindow builds them.</summary>
+    Private Function TemplateName(ByVal sType As String, ByVal sSubType As String, ByVal sSubType2 As String) As String
+        Dim sName As String = sType + n.bn(532305725) + sSubType
+        If sSubType2 <> String.Empty Then sName += n.bn(532305725) + sSubType2
+        Return sName
+    End Function
 
     Private Sub Remove(ByVal sID As String)
         If Not levels.ContainsKey(sID) Then Exit Sub
         Dim lv As String() = CType(levels(sID), String())
         Dim subTypes As Hashtable = CType(an(lv(0)), Hashtable)
         Dim thirdLevel As Hashtable = CType(subTypes(lv(1)), Hashtable)
-        Dim sName As String = lv(0) + n.bn(532305725) + lv(1)
-        If lv(2) <> String.Empty Then
-            thirdLevel.Remove(lv(2))
-            sName += n.bn(532305725) + lv(2)
-        End If
+        If lv(2) <> String.Empty Then thirdLevel.Remove(lv(2))
         If thirdLevel.Count = 0 Then subTypes.Remove(lv(1))
         If subTypes.Count = 0 Then an.Remove(lv(0))
-        ao.Remove(sName)
+        ao.Remove(TemplateName(lv(0), lv(1), lv(2)))
         al.Remove(sID)
         levels.Remove(sID)
     End Sub
