@@ -333,7 +333,7 @@ Partial Public Class MainWindow
         Data(selectedId).IsSelected() = True
         imgImage.InfoFile = Data(selectedId).FullPath
     End Sub
-    Dim sNew As ArrayList
+    Dim sNew As New ArrayList
     Private _cmdRun As Boolean
     Public Sub SetOutputPaths(sender As Object, e As RoutedEventArgs)
         'Store thses inside the file
@@ -403,6 +403,11 @@ Partial Public Class MainWindow
     End Sub
     Private Sub BrowseForMergeImage(sender As Object, e As RoutedEventArgs)
         Dim sFile As String = imgMerge.BrowseForFile(Me)
+        ' The chosen file becomes the custom merge image, which the image options then keep.
+        If sFile IsNot Nothing Then
+            MergeSettings.CustomImagePath = sFile
+            MergeSettings.IsCustomImage = True
+        End If
     End Sub
     Private Sub ImageListChange()
         'Deselect them

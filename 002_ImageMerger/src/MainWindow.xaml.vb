@@ -40,6 +40,8 @@ Partial Public Class MainWindow
         ' The controls' templates are applied by the first layout pass, before Loaded; the steps
         ' that are not shown are Hidden, not Collapsed, so theirs are applied too.
         AddHandler Me.Loaded, AddressOf BindMergeSettings
+        ' From here on SetOutputPaths saves the output template the user picks.
+        _cmdRun = True
 
     End Sub
 
@@ -326,9 +328,9 @@ Partial Public Class MainWindow
 
             cboCanvasRelative.SetBinding(ComboBox.SelectedIndexProperty, lBinding)
 
-            ' The merge preview is bound to MergeSettings, not to a layer, so it follows
-            ' SourceImagePath, which LoadStep3 sets.
-            lBinding = New Binding("SourceImagePath")
+            ' The merge image preview is bound to MergeSettings, not to a layer, so it follows
+            ' MergeImagePath, the template's or the custom merge image.
+            lBinding = New Binding("MergeImagePath")
             lBinding.Source = MergeSettings
             lBinding.Mode = BindingMode.TwoWay
 

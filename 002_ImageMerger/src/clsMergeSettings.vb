@@ -211,6 +211,8 @@ Public Class clsMergeSettings
         Finally
             _Update = True
         End Try
+        ' The image layers take the current photo and merge image, not the stored paths.
+        If IsTemplateImage Then MergeImagePath = TemplateMergeSource Else ImageChanged()
         RaiseEvent LayersChanged(Me, New PropertyChangedEventArgs("Layers"))
     End Sub
 
