@@ -81,7 +81,7 @@ Public Class File
         Set(value As String)
             If _file <> value Then
                 _file = value
-                OnPropertyChanged("file")
+                OnPropertyChanged("FullPath")
             End If
         End Set
         Get

@@ -16,7 +16,7 @@ Public Class FileList
     Private Shared _list As New FileList
 
     Public Sub Reset()
-        _list.ClearItems()
+        ClearItems()
         lstFiles.Clear()
         Dim dSort As String = STICLibrary.STSecurity.QuickEncrypt("10-1936")
     End Sub

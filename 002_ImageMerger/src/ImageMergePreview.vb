@@ -430,13 +430,13 @@ Public Class ImageMergePreview
 		SB.AppendLine("<!-- settings -->")
 		SB.AppendLine("<Width>" & Me.InfoCustomHeight & "</Width>")
 		SB.AppendLine("<Height>" & Me.InfoCustomWidth & "</Height>")
-		SB.AppendLine("<EndingPoint>" & Me.InfoEndingPoint.X & "," & Me.InfoEndingPoint.Y & "</EndingPoint>")
+		SB.AppendLine("<EndingPoint>" & Me.InfoEndingPoint.ToString(Globalization.CultureInfo.InvariantCulture) & "</EndingPoint>")
 		SB.AppendLine("<EndIntensity>" & Me.InfoEndIntensity & "</EndIntensity>")
 		SB.AppendLine("<GradientType>" & Me.InfoGradientType & "</GradientType>")
 		SB.AppendLine("<HorizontalAlignment>" & sHAlignment & "</HorizontalAlignment>")
 		SB.AppendLine("<HorizontalPadding>" & Me.InfoHorizontalPadding & "</HorizontalPadding>")
 		SB.AppendLine("<MergeAreaType>" & Me.InfoMergeAreaType & "</MergeAreaType>")
-		SB.AppendLine("<StartingPoint>" & Me.InfoStartingPoint.X & "," & Me.InfoStartingPoint.Y & "</StartingPoint>")
+		SB.AppendLine("<StartingPoint>" & Me.InfoStartingPoint.ToString(Globalization.CultureInfo.InvariantCulture) & "</StartingPoint>")
 		SB.AppendLine("<StartingIntensity>" & Me.InfoStartIntensity & "</StartingIntensity>")
 		SB.AppendLine("<VerticalAlignment>" & sVAlignment & "</VerticalAlignment>")
 		SB.AppendLine("<VerticalPadding>" & Me.InfoVerticalPadding & "</VerticalPadding>")
@@ -469,14 +469,14 @@ Public Class ImageMergePreview
 
 		InfoCustomHeight = Fast_GetInnerText(sXml, "Width")
 		InfoCustomWidth = Fast_GetInnerText(sXml, "Height")
-		' Coordinates are split on the comma, matching the X,Y form written by SettingsToXML.
-		InfoEndingPoint = New Windows.Point(Fast_GetInnerText(sXml, "EndingPoint").Split(",")(0), Fast_GetInnerText(sXml, "EndingPoint").Split(",")(1))
+		' Points are read in the invariant culture, matching the X,Y form written by SettingsToXML.
+		InfoEndingPoint = Windows.Point.Parse(Fast_GetInnerText(sXml, "EndingPoint"))
 		InfoEndIntensity = Fast_GetInnerText(sXml, "EndIntensity")
 		InfoGradientType = Fast_GetInnerText(sXml, "GradientType")
 		sHAlignment = Fast_GetInnerText(sXml, "HorizontalAlignment")
 		InfoHorizontalPadding = Fast_GetInnerText(sXml, "HorizontalPadding")
 		InfoMergeAreaType = Fast_GetInnerText(sXml, "MergeAreaType")
-		InfoStartingPoint = New Windows.Point(Fast_GetInnerText(sXml, "StartingPoint").Split(",")(0), Fast_GetInnerText(sXml, "StartingPoint").Split(",")(1))
+		InfoStartingPoint = Windows.Point.Parse(Fast_GetInnerText(sXml, "StartingPoint"))
 		InfoStartIntensity = Fast_GetInnerText(sXml, "StartingIntensity")
 		sVAlignment = Fast_GetInnerText(sXml, "VerticalAlignment")
 		InfoVerticalPadding = Fast_GetInnerText(sXml, "VerticalPadding")
@@ -869,7 +869,7 @@ Public Class ImageMergePreview
 
 		Dim binaryData As Byte() = Convert.FromBase64String(b64Str)
 		Using ms As New IO.MemoryStream(binaryData)
-			r = Windows.Media.Imaging.BitmapFrame.Create(ms)
+			r = Windows.Media.Imaging.BitmapFrame.Create(ms, Windows.Media.Imaging.BitmapCreateOptions.None, Windows.Media.Imaging.BitmapCacheOption.OnLoad)
 		End Using
 
 		Return r

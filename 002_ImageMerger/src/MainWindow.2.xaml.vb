@@ -129,9 +129,9 @@ Partial Public Class MainWindow
 
         'Save it
         MergeT_x_.aq(TemplateID, MergeSettings.SettingsXML, TemplateType)
-        ' Trim removes backslashes at either end, e.g. C:\App\ becomes C:\App, before
+        ' TrimEnd removes backslashes at the end, e.g. C:\App\ becomes C:\App, before
         ' n.bn(532301311) is appended.
-        MergeT_x_.aq(AppDomain.CurrentDomain.BaseDirectory.Trim("\"c) + n.bn(532301311))
+        MergeT_x_.aq(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + n.bn(532301311))
     End Sub
 
     Private Sub handleTemplateTreeInit_x_()
@@ -269,9 +269,9 @@ Partial Public Class MainWindow
             Else
                 mergePreviewCtl.InfoShowWatermark = False
             End If
-            ' A file whose output path equals its source path is not exported, but it is still
-            ' added to sNew and re-added to the list afterwards.
-            If objFile.FullPath <> objFile.OutputFile Then
+            ' A file whose output path equals its source path is written over only under the
+            ' replace option (index 2). Either way it is added to sNew and re-added to the list.
+            If objFile.FullPath <> objFile.OutputFile OrElse optOutputTemplate.SelectedIndex = 2 Then
                 mergePreviewCtl.ExportImage(objFile.OutputFile)
             End If
             sNew.Add(objFile.OutputFile)

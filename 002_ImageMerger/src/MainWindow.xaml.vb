@@ -107,16 +107,15 @@ Partial Public Class MainWindow
 
         Try
 
-            ' The updater is copied over ImageMerger.exe, with overwrite on, before the launch, so
-            ' the process started next runs the copied file with "/update".
-            System.IO.File.Copy(AppPaths.Resolve("ImageMergerUpdater.exe"), AppPaths.Resolve("ImageMerger.exe"), True)
+            ' The updater is copied beside itself, with overwrite on, before the launch, so the
+            ' process started next runs the copy with "/update" and the updater's own file stays free.
+            System.IO.File.Copy(AppPaths.Resolve("ImageMergerUpdater.exe"), AppPaths.Resolve("ImageMergerUpdater.run.exe"), True)
 
-            ' If the copy throws, this line is skipped; any exception from either step is caught
-            ' and ignored, so the user sees no message.
-            Process.Start(AppPaths.Resolve("ImageMerger.exe"), "/update")
+            ' If the copy throws, this line is skipped; an exception from either step is shown.
+            Process.Start(AppPaths.Resolve("ImageMergerUpdater.run.exe"), "/update")
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -609,9 +608,9 @@ Partial Public Class MainWindow
         ' built are kept.
         If MergeSettings.Layers.Count < 1 Then
 
-            ' Trim strips the backslash at either end of the base directory, so exactly one
+            ' TrimEnd strips the backslash at the end of the base directory, so exactly one
             ' separator is joined: "X:\Tool\" becomes "X:\Tool\Templates\Merge as Image.xml".
-            MergeT_x_.LoadFromFile(AppDomain.CurrentDomain.BaseDirectory.Trim("\"c) + "\Templates\Merge as Image.xml")
+            MergeT_x_.LoadFromFile(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + "\Templates\Merge as Image.xml")
             handleTemplateTreeInit_x_()
             mergePreviewCtl.DrawComponent()
 

@@ -114,10 +114,9 @@ Public Class MergeComponent
 
         'Export
         Dim sFullPath As String = filename
-        ' The folder is everything before the last backslash, so filename must contain a
-        ' backslash-separated folder.
+        ' The folder is taken from the full path, so a bare file name or forward slashes also work.
         Dim sFileName As String = filename.Substring(filename.LastIndexOf("\") + 1, filename.Length - filename.LastIndexOf("\") - 1)
-        Dim sFolder As String = filename.Substring(0, filename.Length - sFileName.Length - 1)
+        Dim sFolder As String = IO.Path.GetDirectoryName(IO.Path.GetFullPath(filename))
         ' CreateDirectory also creates missing parent folders and does nothing if the folder
         ' exists.
         System.IO.Directory.CreateDirectory(sFolder)
@@ -582,11 +581,12 @@ Public Class MergeComponent
                     v = vContentCoverIniz 'Il primo ciclo deve settarla del grid altrimenti richiama ricorsivamente la sub
                     lTry += 1
                     Dim CoverLayerSize2 As Size = Me.RetriveSize(Me.InfoMergeSettings.Layers(lL.AreaCustomRelativeTo + 1), lL, lTry)
+                    ' lTry has been raised twice here, so the first level is 2.
                     If (CoverLayerSize2.Width = 0.001 AndAlso CoverLayerSize2.Height = 0.001) Then
-                        If lTry = 1 Then
+                        If lTry = 2 Then
                             v = vContentCoverIniz
                         Else
-                            Return lReturn
+                            Return CoverLayerSize2
                         End If
                     Else
                         v = CInt(CoverLayerSize2.Height)
@@ -678,11 +678,12 @@ Public Class MergeComponent
                     If Not lL.AreaCustomRelativeTo = lL.LayerListIndex Then
                         lTry += 1
                         Dim PosGridSize As Size = Me.RetriveSize(Me.InfoMergeSettings.Layers(lL.AreaCustomRelativeTo), lL, lTry)
+                        ' lTry has been raised twice here, so the first level is 2.
                         If (PosGridSize.Width = 0.001 AndAlso PosGridSize.Height = 0.001) Then
-                            If lTry = 1 Then
+                            If lTry = 2 Then
                                 v = vDimensionPixel
                             Else
-                                Return lReturn
+                                Return PosGridSize
                             End If
                         Else
                             v = CInt(PosGridSize.Height)

@@ -39,9 +39,10 @@ Public Class ReviewListItem
         MyBase.OnApplyTemplate()
 
         ' Both stay Nothing if the template has no part of that name and type. XmlSettings depends
-        ' on MergePreviewer being set.
+        ' on MergePreviewer being set, so settings that came before the template are loaded here.
         ImagePreviewer = TryCast(GetTemplateChild("PreviewImageSource"), ImagePreview)
         MergePreviewer = TryCast(GetTemplateChild("PreviewImageMerge"), MergePreview)
+        If InfoMergeSettings <> String.Empty Then XmlSettings(InfoMergeSettings)
     End Sub
 
     <DisplayName("ImageSource")> _
@@ -123,6 +124,8 @@ Public Property InfoCaptionMerge As String
         'This converts an xml settings string 
         'to the InfoMergeSettings object, then sets
         'the MergePreview.InfoMergeSettings
+        ' Before the template is applied there is no previewer yet; OnApplyTemplate loads them.
+        If MergePreviewer Is Nothing Then Return
         Try
             Dim Settings As New clsMergeSettings
             Settings.LoadXML(sxml)

@@ -10,14 +10,13 @@ Public Class clsLayerSettings
     Private Shared list As clsLayerSettings = New clsLayerSettings()
 
     Public Shared Function GetList() As clsLayerSettings
-        ' Each call creates a new shared list, and Reset clears only the list from the latest
-        ' call.
+        ' Each call creates a new list, so every caller has its own.
         list = New clsLayerSettings
         Return list
     End Function
 
     Public Sub Reset()
-        list.ClearItems()
+        ClearItems()
     End Sub
 
     Public Sub AddLayer(Optional ByVal LayerName As String = "")

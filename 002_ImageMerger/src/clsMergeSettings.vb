@@ -75,7 +75,7 @@ Public Class clsMergeSettings
             If IO.File.Exists(MergeImagePath) Then
                 sXML = "<b64img>" & STImage.ImageToBase64(STImage.LoadImage(MergeImagePath, False, True)) & "</b64img>"
             End If
-            sb.AppendLine(FastXML("TemplateMergeSource", sXML))
+            sb.AppendLine("<TemplateMergeSource>" & sXML & "</TemplateMergeSource>")
         Else
             sb.AppendLine(FastXML("TemplateMergeSource", String.Empty))
         End If
@@ -223,11 +223,11 @@ Public Class clsMergeSettings
     End Function
 
     ''' <summary>
-    ''' The value is wrapped as written, so FastXML("hint", "x") gives "&lt;hint&gt;x&lt;/hint&gt;".
-    ''' A value of Nothing gives an empty element.
+    ''' The value is escaped and wrapped, so FastXML("hint", "a&amp;b") gives
+    ''' "&lt;hint&gt;a&amp;amp;b&lt;/hint&gt;". A value of Nothing gives an empty element.
     ''' </summary>
     Private Function FastXML(ByVal Tag As String, ByVal Value As String) As String
-        Return "<" & Tag & ">" & Value & "</" & Tag & ">"
+        Return "<" & Tag & ">" & Security.SecurityElement.Escape(Value) & "</" & Tag & ">"
     End Function
 #End Region
 #Region " Properties "
