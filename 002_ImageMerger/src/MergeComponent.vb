@@ -115,7 +115,6 @@ Public Class MergeComponent
         'Export
         Dim sFullPath As String = filename
         ' The folder is taken from the full path, so a bare file name or forward slashes also work.
-        Dim sFileName As String = filename.Substring(filename.LastIndexOf("\") + 1, filename.Length - filename.LastIndexOf("\") - 1)
         Dim sFolder As String = IO.Path.GetDirectoryName(IO.Path.GetFullPath(filename))
         ' CreateDirectory also creates missing parent folders and does nothing if the folder
         ' exists.
