@@ -11,7 +11,7 @@ Partial Public Class MainWindow
 #Region " --| [ Properties ] |-------------------------------------------------------------- "
 
     Public WithEvents Data As FileList
-    Public MergeT_x_ As CTemplate_x_
+    Public MergeTemplates As CTemplate
 
     Public WithEvents MergeSettings As clsMergeSettings
 
@@ -28,7 +28,7 @@ Partial Public Class MainWindow
         ' InitializeComponent sets their first selection.
         Data = FileList.GetList()
         MergeSettings = New clsMergeSettings
-        MergeT_x_ = New CTemplate_x_
+        MergeTemplates = New CTemplate
         updateTimer = New System.Windows.Threading.DispatcherTimer
         dataBinding = New Binding()
         dataBinding.Source = Data
@@ -610,8 +610,8 @@ Partial Public Class MainWindow
 
             ' TrimEnd strips the backslash at the end of the base directory, so exactly one
             ' separator is joined: "X:\Tool\" becomes "X:\Tool\Templates\Merge as Image.xml".
-            MergeT_x_.LoadFromFile(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + "\Templates\Merge as Image.xml")
-            handleTemplateTreeInit_x_()
+            MergeTemplates.LoadFromFile(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + "\Templates\Merge as Image.xml")
+            handleTemplateTreeInit()
             mergePreviewCtl.DrawComponent()
 
         End If

@@ -1,5 +1,5 @@
 ''' <summary>
-''' MainWindow's template store (CTemplate_x_), the part of ImageMerger that runs without WPF.
+''' MainWindow's template store (CTemplate), the part of ImageMerger that runs without WPF.
 ''' </summary>
 <TestFixture>
 Public Class TemplateStoreTests
@@ -9,40 +9,40 @@ Public Class TemplateStoreTests
         Return Path.Combine(TestContext.CurrentContext.TestDirectory, "Templates", "Merge as Image.xml")
     End Function
 
-    Private Shared Function TemplateXML(ByVal id As String, ByVal category As String, ByVal name As String) As String
+    Private Shared Function TemplateDocument(ByVal id As String, ByVal category As String, ByVal name As String) As String
         Return "<template id=""" & id & """><category>" & category & "</category><meta><Name>" & name & "</Name></meta></template>"
     End Function
 
     <Test>
     Public Sub TheShippedTemplatesFillTheTreeTheNamesAndTheXML()
-        Dim store As New ImageMerger.CTemplate_x_
+        Dim store As New ImageMerger.CTemplate
         store.LoadFromFile(Shipped())
 
-        Dim subTypes As Hashtable = store.an("Merge")
+        Dim subTypes As Hashtable = store.PresetTree("Merge")
         CollectionAssert.AreEquivalent({"Side by side", "Top and bottom"}, subTypes.Keys)
         Assert.AreEqual(0, CType(subTypes("Side by side"), Hashtable).Count)
-        Assert.AreEqual("side-by-side", store.ao("Merge" & Sep & "Side by side"))
-        Assert.AreEqual("top-bottom", store.ao("Merge" & Sep & "Top and bottom"))
-        StringAssert.StartsWith("<template id=""top-bottom"">", store.al("top-bottom"))
-        StringAssert.Contains("<ContentType>4</ContentType>", store.al("top-bottom"))
+        Assert.AreEqual("side-by-side", store.TemplateIDs("Merge" & Sep & "Side by side"))
+        Assert.AreEqual("top-bottom", store.TemplateIDs("Merge" & Sep & "Top and bottom"))
+        StringAssert.StartsWith("<template id=""top-bottom"">", store.TemplateXML("top-bottom"))
+        StringAssert.Contains("<ContentType>4</ContentType>", store.TemplateXML("top-bottom"))
     End Sub
 
     <Test>
     Public Sub AnAddedTemplateIsWrittenAndLoadsBack()
-        Dim store As New ImageMerger.CTemplate_x_
+        Dim store As New ImageMerger.CTemplate
         store.LoadFromFile(Shipped())
-        Dim xml As String = TemplateXML("mine", "Frames", "Wide &amp; thin")
-        store.aq("mine", xml, "User")
-        Assert.AreEqual("mine", store.ao("User" & Sep & "Frames" & Sep & "Wide & thin"))
+        Dim xml As String = TemplateDocument("mine", "Frames", "Wide &amp; thin")
+        store.AddTemplate("mine", xml, "User")
+        Assert.AreEqual("mine", store.TemplateIDs("User" & Sep & "Frames" & Sep & "Wide & thin"))
 
         Dim file As String = Path.GetTempFileName()
         Try
-            store.aq(file)
-            Dim loaded As New ImageMerger.CTemplate_x_
+            store.SaveToFile(file)
+            Dim loaded As New ImageMerger.CTemplate
             loaded.LoadFromFile(file)
-            Assert.AreEqual(xml, loaded.al("mine"))
-            Assert.AreEqual("mine", CType(loaded.an("User")("Frames"), Hashtable)("Wide & thin"))
-            Assert.AreEqual("side-by-side", loaded.ao("Merge" & Sep & "Side by side"))
+            Assert.AreEqual(xml, loaded.TemplateXML("mine"))
+            Assert.AreEqual("mine", CType(loaded.PresetTree("User")("Frames"), Hashtable)("Wide & thin"))
+            Assert.AreEqual("side-by-side", loaded.TemplateIDs("Merge" & Sep & "Side by side"))
         Finally
             IO.File.Delete(file)
         End Try
@@ -50,13 +50,13 @@ Public Class TemplateStoreTests
 
     <Test>
     Public Sub ATemplateAddedAgainReplacesItsOldPlace()
-        Dim store As New ImageMerger.CTemplate_x_
-        store.aq("mine", TemplateXML("mine", "Frames", "Wide"), "User")
-        store.aq("mine", TemplateXML("mine", "Borders", "Wide"), "User")
+        Dim store As New ImageMerger.CTemplate
+        store.AddTemplate("mine", TemplateDocument("mine", "Frames", "Wide"), "User")
+        store.AddTemplate("mine", TemplateDocument("mine", "Borders", "Wide"), "User")
 
-        CollectionAssert.AreEquivalent({"Borders"}, CType(store.an("User"), Hashtable).Keys)
-        Assert.IsFalse(store.ao.ContainsKey("User" & Sep & "Frames" & Sep & "Wide"))
-        Assert.AreEqual("mine", store.ao("User" & Sep & "Borders" & Sep & "Wide"))
-        Assert.AreEqual(1, store.al.Count)
+        CollectionAssert.AreEquivalent({"Borders"}, CType(store.PresetTree("User"), Hashtable).Keys)
+        Assert.IsFalse(store.TemplateIDs.ContainsKey("User" & Sep & "Frames" & Sep & "Wide"))
+        Assert.AreEqual("mine", store.TemplateIDs("User" & Sep & "Borders" & Sep & "Wide"))
+        Assert.AreEqual(1, store.TemplateXML.Count)
     End Sub
 End Class

@@ -91,17 +91,17 @@ Partial Public Class MainWindow
         mergePreviewCtl.SetBinding(MergePreview.InfoMergeSettingsProperty, bMergeSettings)
         mergePreviewCtl.DrawComponent()
     End Sub
-    Private Sub SelectTemplate_x_(TemplateName_x_ As String)
-        ' The name is mapped through ao to an ID, and the ID is mapped through al to XML. If
+    Private Sub SelectTemplate(TemplateName As String)
+        ' The name is mapped through TemplateIDs to an ID, and the ID through TemplateXML to XML. If
         ' either key is missing, nothing changes.
-        If MergeT_x_.ao.ContainsKey(TemplateName_x_) Then
-            Dim sID_x_ As String = CStr(MergeT_x_.ao(TemplateName_x_))
-            If MergeT_x_.al.ContainsKey(sID_x_) Then
+        If MergeTemplates.TemplateIDs.ContainsKey(TemplateName) Then
+            Dim sID As String = CStr(MergeTemplates.TemplateIDs(TemplateName))
+            If MergeTemplates.TemplateXML.ContainsKey(sID) Then
                 'Remove and rebind
                 BindingOperations.ClearBinding(mergePreviewCtl, MergePreview.InfoMergeSettingsProperty)
                 RemoveSettingBindings()
                 'Load
-                MergeSettings.LoadXML(CStr(MergeT_x_.al(sID_x_)))
+                MergeSettings.LoadXML(CStr(MergeTemplates.TemplateXML(sID)))
                 'Rebind
                 BindMergeSettings()
             End If
@@ -128,21 +128,21 @@ Partial Public Class MainWindow
         End If
 
         'Save it
-        MergeT_x_.aq(TemplateID, MergeSettings.SettingsXML, TemplateType)
+        MergeTemplates.AddTemplate(TemplateID, MergeSettings.SettingsXML, TemplateType)
         ' TrimEnd removes backslashes at the end, e.g. C:\App\ becomes C:\App, before
         ' n.bn(532301311) is appended.
-        MergeT_x_.aq(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + n.bn(532301311))
+        MergeTemplates.SaveToFile(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + n.bn(532301311))
     End Sub
 
-    Private Sub handleTemplateTreeInit_x_()
-        handleTemplateTree_x_(cboPresetTypes, MergeT_x_.an)
+    Private Sub handleTemplateTreeInit()
+        handleTemplateTree(cboPresetTypes, MergeTemplates.PresetTree)
     End Sub
-    Private Sub handleTemplateTree_x_(cboObj As ComboBox, hObj As Hashtable)
+    Private Sub handleTemplateTree(cboObj As ComboBox, hObj As Hashtable)
         cboObj.Items.Clear()
 
         'Main Categories
-        For Each s_x_ As String In hObj.Keys
-            cboObj.Items.Add(s_x_)
+        For Each sKey As String In hObj.Keys
+            cboObj.Items.Add(sKey)
         Next
 
         'Select the first
@@ -155,8 +155,8 @@ Partial Public Class MainWindow
         End If
 
         'Select the sub-type
-        If sType <> String.Empty AndAlso MergeT_x_.an.ContainsKey(sType) Then
-            handleTemplateTree_x_(cboPresetSubType1, CType(MergeT_x_.an(sType), Hashtable))
+        If sType <> String.Empty AndAlso MergeTemplates.PresetTree.ContainsKey(sType) Then
+            handleTemplateTree(cboPresetSubType1, CType(MergeTemplates.PresetTree(sType), Hashtable))
         End If
     End Sub
     Private Sub handleTemplateTreeSelect2_x_(sender As Object, e As EventArgs)
@@ -170,17 +170,17 @@ Partial Public Class MainWindow
         End If
 
         'Select the sub-type
-        If sType <> String.Empty AndAlso MergeT_x_.an.ContainsKey(sType) AndAlso CBool(sType <> String.Empty) AndAlso MergeT_x_.an(sType).ContainsKey(sSubType1) = True Then
+        If sType <> String.Empty AndAlso MergeTemplates.PresetTree.ContainsKey(sType) AndAlso MergeTemplates.PresetTree(sType).ContainsKey(sSubType1) = True Then
             ' A value above zero from CallByName means a third level exists. Otherwise the
             ' two-level name is selected directly, and the third combo is emptied and hidden while
             ' keeping its layout space.
-            If CallByName(MergeT_x_.an(sType)(sSubType1), n.bn(532301098), CallType.Get) > 0 Then
-                handleTemplateTree_x_(cboPresetSubType2, MergeT_x_.an(sType)(sSubType1))
+            If CallByName(MergeTemplates.PresetTree(sType)(sSubType1), n.bn(532301098), CallType.Get) > 0 Then
+                handleTemplateTree(cboPresetSubType2, MergeTemplates.PresetTree(sType)(sSubType1))
                 grpSubType2.Visibility = Visibility.Visible
             Else
-                ' Names are the combo levels joined by n.bn(532305725), so the keys in ao must be
-                ' built the same way (see also 223).
-                SelectTemplate_x_(sType + n.bn(532305725) + sSubType1)
+                ' Names are the combo levels joined by n.bn(532305725), as CTemplate builds the
+                ' keys of TemplateIDs.
+                SelectTemplate(sType + n.bn(532305725) + sSubType1)
                 cboPresetSubType2.Items.Clear()
                 grpSubType2.Visibility = Visibility.Hidden
             End If
@@ -202,7 +202,7 @@ Partial Public Class MainWindow
 
         'Select the template ID
         If sType <> String.Empty AndAlso sSubType1 <> String.Empty AndAlso sSubType2 <> String.Empty Then
-            SelectTemplate_x_(sType + n.bn(532305725) + sSubType1 + n.bn(532305725) + sSubType2)
+            SelectTemplate(sType + n.bn(532305725) + sSubType1 + n.bn(532305725) + sSubType2)
         End If
     End Sub
 
@@ -292,18 +292,18 @@ Partial Public Class MainWindow
         optOutputTemplate.SelectedIndex = STSettings.Load(n.bn(532301130), Nothing, 0)
 
         'Counter
-        Dim iCount_x_ As Long = STSettings.Load(n.bn(532300989), Nothing, 0)
+        Dim iCount As Long = STSettings.Load(n.bn(532300989), Nothing, 0)
         ' Data.Count is read after the outputs are re-added, so the stored counter grows by that
         ' many files.
-        iCount_x_ += Data.Count
+        iCount += Data.Count
 
         'Save it
-        STSettings.Save(n.bn(532300989), iCount_x_.ToString(), String.Empty)
+        STSettings.Save(n.bn(532300989), iCount.ToString(), String.Empty)
 
     End Sub
 
     Private Sub OpenInExplorer(sender As Object, e As RoutedEventArgs)
-        f.at(sNew)
+        Explorer.OpenFolderOf(sNew)
     End Sub
 
     Private Sub RestartNew(sender As Object, e As RoutedEventArgs) Handles lblMergeNew.MouseLeftButtonUp
