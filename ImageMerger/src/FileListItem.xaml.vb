@@ -40,7 +40,7 @@ Public Class FileListItem 'INPUT : Index, ImgSource, Filename, Path -  OUTPUT; I
     End Event
 
     'Private VALUES
-    Private de As Border
+    Private partSelector As Border
     'Public OBJECTS
     Public Shared ReadOnly InfoFilenameProperty As DependencyProperty = DependencyProperty.Register("InfoFilename", GetType(String), GetType(FileListItem), New FrameworkPropertyMetadata(Nothing))
     Public Shared ReadOnly InfoImageSourceProperty As DependencyProperty = DependencyProperty.Register("InfoImageSource", GetType(ImageSource), GetType(FileListItem), New FrameworkPropertyMetadata(Nothing))
@@ -124,13 +124,12 @@ Public Class FileListItem 'INPUT : Index, ImgSource, Filename, Path -  OUTPUT; I
 
         ' The part is optional: if it is missing or not a Border, the item still shows but a click
         ' cannot select it.
-        Dim border As Border = TryCast(GetTemplateChild("Part_Selector"), Border)
-        de = border
+        partSelector = TryCast(GetTemplateChild("Part_Selector"), Border)
 
-        If (de IsNot Nothing) Then
+        If (partSelector IsNot Nothing) Then
             ' This runs again whenever the template is reapplied, and each new border gets its own
             ' handler.
-            AddHandler de.MouseLeftButtonDown, AddressOf ButtonInfoOnClick
+            AddHandler partSelector.MouseLeftButtonDown, AddressOf ButtonInfoOnClick
         End If
     End Sub
 
