@@ -618,20 +618,20 @@ Public Class ImageMergePreview
 				myImgSource.SetBinding(Controls.Image.SourceProperty, bind2)
 			End If
 
-			Dim imgMergewdth As Int64 = myImgMerge.Source.Height
-			Dim imgMergehght As Int64 = myImgMerge.Source.Width
-			Dim imgMergeAreawdth As Int64 = myImgWatermark.Source.Height
-			Dim imgMergeAreahght As Int64 = myImgWatermark.Source.Width
+			Dim imgMergeHeight As Int64 = myImgMerge.Source.Height
+			Dim imgMergeWidth As Int64 = myImgMerge.Source.Width
+			Dim imgMergeAreaHeight As Int64 = myImgWatermark.Source.Height
+			Dim imgMergeAreaWidth As Int64 = myImgWatermark.Source.Width
 
 			' Each ratio is displayed size over source size on the same axis. For example, a base
 			' 1000 high shown at 500 gives 0.5.
-			Dim imgHeightRatio As Double = myImgMerge.ActualHeight / imgMergewdth
-			Dim imgWidthRatio As Double = myImgMerge.ActualWidth / imgMergehght
+			Dim imgHeightRatio As Double = myImgMerge.ActualHeight / imgMergeHeight
+			Dim imgWidthRatio As Double = myImgMerge.ActualWidth / imgMergeWidth
 
 			' Overlay size in display units: an overlay 400 high over that base becomes 200.
 			' Conversion to Int64 rounds.
-			Dim newHeight As Int64 = imgMergeAreawdth * imgHeightRatio
-			Dim newWidth As Int64 = imgMergeAreahght * imgWidthRatio
+			Dim newHeight As Int64 = imgMergeAreaHeight * imgHeightRatio
+			Dim newWidth As Int64 = imgMergeAreaWidth * imgWidthRatio
 
 
 			' Values other than 0..3 leave the overlay size from the previous call.
@@ -670,8 +670,8 @@ Public Class ImageMergePreview
 				' The watermark is 20 units narrower than a base under 276 wide and capped at 256
 				' otherwise; 276 is where both rules give 256. A base 200 wide gives 180, shown at
 				' ratio 0.5 as 90 with a 5-unit inset.
-				If imgMergehght < 276 Then
-					myImgWatermark2.Width = imgMergehght - 20
+				If imgMergeWidth < 276 Then
+					myImgWatermark2.Width = imgMergeWidth - 20
 				Else
 					myImgWatermark2.Width = 256
 				End If
@@ -922,7 +922,6 @@ Public Class ImageMergePreview
 
 		encoder.Frames.Add(BitmapFrame.Create(r))
 
-		Dim tmppath As String = filename
 		' The path must contain a backslash; without one the directory part cannot be cut out and
 		' Substring throws.
 		Dim tmpFileName As String = filename.Substring(filename.LastIndexOf("\") + 1, filename.Length - filename.LastIndexOf("\") - 1)
