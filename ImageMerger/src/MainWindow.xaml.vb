@@ -356,227 +356,225 @@ Partial Public Class MainWindow
         Dim LSettings As New LayerSettings
         Dim lBinding As Binding
 
-        Dim lClass As Object = lLayer
-
         lBinding = New Binding("LayerName")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoLayerNameProperty, lBinding)
 
         ' No mode is given here, so the direction comes from the property's own default.
         lBinding = New Binding("Show_LayerSource")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         LSettings.SetBinding(LayerSettings.InfoShowLayerSourceProperty, lBinding)
 
         lBinding = New Binding("LayerIndex")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoLayerIndexProperty, lBinding)
 
         '-- CONTENT --
 
         lBinding = New Binding("ContentType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoContentTypeProperty, lBinding)
 
         lBinding = New Binding("ContentText")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoContentTextProperty, lBinding)
 
         lBinding = New Binding("ContentImagePath")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoContentImagePathProperty, lBinding)
 
         lBinding = New Binding("ContentColorStart")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoContentColorStartProperty, lBinding)
 
         lBinding = New Binding("ContentColorEnd")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoContentColorEndProperty, lBinding)
 
         '-- AREA --
 
         lBinding = New Binding("Area")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaProperty, lBinding)
 
         lBinding = New Binding("AreaCustomWidth")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomWidthProperty, lBinding)
 
         lBinding = New Binding("AreaCustomWidthType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomWidthTypeProperty, lBinding)
 
         lBinding = New Binding("AreaCustomHeight")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomHeightProperty, lBinding)
 
         lBinding = New Binding("AreaCustomHeightType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomHeightTypeProperty, lBinding)
 
         lBinding = New Binding("AreaCustomRelativeTo")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaCustomRelativeToProperty, lBinding)
 
         lBinding = New Binding("AreaStretchType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaStretchTypeProperty, lBinding)
 
         lBinding = New Binding("AreaProportions")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaProportionsProperty, lBinding)
 
         lBinding = New Binding("AreaAlignment")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoAreaAlignmentProperty, lBinding)
 
         '-- MARGINS --
 
         lBinding = New Binding("MarginLeft")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginLeftProperty, lBinding)
 
         lBinding = New Binding("MarginLeftType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginLeftTypeProperty, lBinding)
 
         lBinding = New Binding("MarginRight")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginRightProperty, lBinding)
 
         lBinding = New Binding("MarginRightType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginRightTypeProperty, lBinding)
 
         lBinding = New Binding("MarginTop")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginTopProperty, lBinding)
 
         lBinding = New Binding("MarginTopType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginTopTypeProperty, lBinding)
 
         lBinding = New Binding("MarginBottom")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginBottomProperty, lBinding)
 
         lBinding = New Binding("MarginBottomType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoMarginBottomTypeProperty, lBinding)
 
         '-- OPACITY --
 
         lBinding = New Binding("OpacityType")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityTypeProperty, lBinding)
 
         lBinding = New Binding("OpacityStart")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityStartProperty, lBinding)
 
         lBinding = New Binding("OpacityEnd")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityEndProperty, lBinding)
 
         lBinding = New Binding("OpacityStartX")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityStartXProperty, lBinding)
 
         lBinding = New Binding("OpacityStartY")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityStartYProperty, lBinding)
 
         lBinding = New Binding("OpacityEndX")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityEndXProperty, lBinding)
 
         lBinding = New Binding("OpacityEndY")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoOpacityEndYProperty, lBinding)
 
         '-- EFFECTS --
 
         lBinding = New Binding("Effect_Blur")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoEffectBlurProperty, lBinding)
 
         lBinding = New Binding("Effect_DropShadow")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoEffectDropShadowProperty, lBinding)
 
         lBinding = New Binding("Effect_MoreBlur")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.TwoWay
         LSettings.SetBinding(LayerSettings.InfoEffectMoreBlurProperty, lBinding)
 
         '-- EXTRA --
 
         lBinding = New Binding("IsContentTypeBackground")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsContentTypeBackgroundProperty, lBinding)
 
         lBinding = New Binding("IsContentTypeCustomImage")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsContentTypeCustomImageProperty, lBinding)
 
         lBinding = New Binding("IsContentTypeImage")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsContentTypeImageProperty, lBinding)
 
         lBinding = New Binding("IsContentTypeText")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsContentTypeTextProperty, lBinding)
 
         lBinding = New Binding("IsCustomSize")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsCustomSizeProperty, lBinding)
 
         lBinding = New Binding("IsSimpleOpacity")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsSimpleOpacityProperty, lBinding)
 
         lBinding = New Binding("IsExpandedOpacity")
-        lBinding.Source = lClass
+        lBinding.Source = lLayer
         lBinding.Mode = BindingMode.OneWay
         LSettings.SetBinding(LayerSettings.InfoIsExpandedOpacityProperty, lBinding)
 

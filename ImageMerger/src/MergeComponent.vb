@@ -113,7 +113,6 @@ Public Class MergeComponent
         encoder.Frames.Add(BitmapFrame.Create(rtb))
 
         'Export
-        Dim sFullPath As String = filename
         ' The folder is taken from the full path, so a bare file name or forward slashes also work.
         Dim sFolder As String = IO.Path.GetDirectoryName(IO.Path.GetFullPath(filename))
         ' CreateDirectory also creates missing parent folders and does nothing if the folder
@@ -228,8 +227,7 @@ Public Class MergeComponent
 
     Public Sub DrawEffects(ByVal ll As clsLayer)
         'Get grid to effect
-        Dim index As Long = ll.LayerListIndex
-        Dim grid As Grid = DirectCast(Me.ArLayerGrids(CInt(index)), Grid)
+        Dim grid As Grid = DirectCast(Me.ArLayerGrids(ll.LayerListIndex), Grid)
 
         'Control se esiste image
         If grid.Children.Count < 1 Then
@@ -273,11 +271,11 @@ Public Class MergeComponent
             Dim objGridWrapper As New Grid
             objGridWrapper.Tag = "EffectWrapper"
             Dim objEffect = New DropShadowEffect()
-            objEffect.Color = Color.FromArgb(CType(255, Byte), CType(0, Byte), CType(0, Byte), CType(0, Byte))
-            objEffect.Direction = CType(315, Double)
-            objEffect.ShadowDepth = CType(5, Double)
-            objEffect.BlurRadius = CType(5, Double)
-            objEffect.Opacity = CType(1, Double)
+            objEffect.Color = Color.FromArgb(255, 0, 0, 0)
+            objEffect.Direction = 315
+            objEffect.ShadowDepth = 5
+            objEffect.BlurRadius = 5
+            objEffect.Opacity = 1
             objEffect.RenderingBias = RenderingBias.Quality
             Dim objElement = DirectCast(grid.Children(0), Grid)
             grid.Children.Remove(objElement)
@@ -294,22 +292,21 @@ Public Class MergeComponent
         If lL.LayerType = "Background" Then Exit Sub
 
         'Get grid to effect
-        Dim index As Long = lL.LayerListIndex
         ' Only the alpha of the mask colour matters. OpacityStart and OpacityEnd are percentages
         ' from 0 to 100: 50 gives an alpha of 128, while values outside that range overflow the
         ' Byte conversion.
-        Dim grid As Grid = DirectCast(Me.ArLayerGrids(CInt(index)), Grid)
+        Dim grid As Grid = DirectCast(Me.ArLayerGrids(lL.LayerListIndex), Grid)
 
         'Opacity
         Select Case lL.OpacityType
             Case clsLayer.OpacityTypes.Attr
-                grid.OpacityMask = New SolidColorBrush(Color.FromArgb(CType(255 * (lL.OpacityStart / 100), Byte), CType(0, Byte), CType(0, Byte), CType(0, Byte)))
+                grid.OpacityMask = New SolidColorBrush(Color.FromArgb(CType(255 * (lL.OpacityStart / 100), Byte), 0, 0, 0))
             Case clsLayer.OpacityTypes.Linear
                 Dim br As New LinearGradientBrush()
                 br.StartPoint = New Point(lL.OpacityStartX, lL.OpacityStartY)
                 br.EndPoint = New Point(lL.OpacityEndX, lL.OpacityEndY)
-                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityStart / 100), Byte), CType(0, Byte), CType(0, Byte), CType(0, Byte)), CType(0, Double)))
-                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityEnd / 100), Byte), CType(0, Byte), CType(0, Byte), CType(0, Byte)), CType(1, Double)))
+                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityStart / 100), Byte), 0, 0, 0), 0))
+                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityEnd / 100), Byte), 0, 0, 0), 1))
                 grid.OpacityMask = br
             Case clsLayer.OpacityTypes.Radial
                 Dim br As New RadialGradientBrush()
@@ -318,8 +315,8 @@ Public Class MergeComponent
                 ' gives a radius of 1.0, the full element width.
                 br.RadiusX = lL.OpacityEndX * 2
                 br.RadiusY = lL.OpacityEndY * 2
-                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityStart / 100), Byte), CType(0, Byte), CType(0, Byte), CType(0, Byte)), CType(0, Double)))
-                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityEnd / 100), Byte), CType(0, Byte), CType(0, Byte), CType(0, Byte)), CType(1, Double)))
+                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityStart / 100), Byte), 0, 0, 0), 0))
+                br.GradientStops.Add(New GradientStop(Color.FromArgb(CType(255 * (lL.OpacityEnd / 100), Byte), 0, 0, 0), 1))
                 grid.OpacityMask = br
         End Select
 
@@ -327,8 +324,7 @@ Public Class MergeComponent
 
     Public Sub DrawMargins(ByVal lL As clsLayer)
         'Get grid to draw
-        Dim index As Long = lL.LayerListIndex
-        Dim grid As Grid = DirectCast(Me.ArLayerGrids(CInt(index)), Grid)
+        Dim grid As Grid = DirectCast(Me.ArLayerGrids(lL.LayerListIndex), Grid)
 
         'Margin
         Dim th As New Thickness(0)
@@ -378,8 +374,7 @@ Public Class MergeComponent
 
     Public Sub DrawLayer(ByVal lL As clsLayer)
         'Get grid to draw
-        Dim index As Long = lL.LayerListIndex
-        Dim grid As Grid = DirectCast(Me.ArLayerGrids(CInt(index)), Grid)
+        Dim grid As Grid = DirectCast(Me.ArLayerGrids(lL.LayerListIndex), Grid)
 
         'Exit 1
         If lL.LayerType <> "Content" Then Exit Sub
@@ -396,8 +391,8 @@ Public Class MergeComponent
         Select Case lL.ContentType
             Case clsLayer.ContentTypes.Text, clsLayer.ContentTypes.Image, clsLayer.ContentTypes.Widget
                 If lL.AreaStretchType = clsLayer.ShapeTypes.Repeat Then
-                    Dim img As ImageBrush = New ImageBrush(CType(lL.ContentImageSource, ImageSource))
-                    img.Viewport = New Rect(0, 0, CDbl(lL.ContentImageWidth), CDbl(lL.ContentImageHeight))
+                    Dim img As ImageBrush = New ImageBrush(lL.ContentImageSource)
+                    img.Viewport = New Rect(0, 0, lL.ContentImageWidth, lL.ContentImageHeight)
                     img.ViewportUnits = BrushMappingMode.Absolute
                     img.Stretch = Stretch.None
                     img.AlignmentX = AlignmentX.Left
@@ -406,7 +401,7 @@ Public Class MergeComponent
                     gBackground.Background = img
                 Else
                     Dim img As New Image()
-                    img.Source = DirectCast(lL.ContentImageSource, ImageSource)
+                    img.Source = lL.ContentImageSource
                     img.Stretch = Stretch.Fill
                     gBackground.Children.Add(img)
                 End If
@@ -434,7 +429,7 @@ Public Class MergeComponent
                 Dim rectContentBackground As New Border
                 Dim contentBackgroundBrush = New VisualBrush(contentText)
                 If lL.AreaStretchType = clsLayer.ShapeTypes.Repeat Then
-                    contentBackgroundBrush.Viewport = New Rect(0, 0, CDbl(lL.ContentImageWidth), CDbl(lL.ContentImageHeight))
+                    contentBackgroundBrush.Viewport = New Rect(0, 0, lL.ContentImageWidth, lL.ContentImageHeight)
                     contentBackgroundBrush.ViewportUnits = BrushMappingMode.Absolute
                     contentBackgroundBrush.Stretch = Stretch.None
                     contentBackgroundBrush.AlignmentX = AlignmentX.Left
@@ -449,10 +444,10 @@ Public Class MergeComponent
                 rectContentBackground.BorderThickness = New Thickness(0)
                 Dim linearGradientBrush = New LinearGradientBrush
                 ' Both points share y = 1, so the colour gradient runs purely left to right.
-                linearGradientBrush.StartPoint = New Point(0, CDbl(1))
-                linearGradientBrush.EndPoint = New Point(1, CDbl(1))
-                linearGradientBrush.GradientStops.Add(New GradientStop(lL.ContentColorStart, CType(0, Double)))
-                linearGradientBrush.GradientStops.Add(New GradientStop(lL.ContentColorEnd, CType(1, Double)))
+                linearGradientBrush.StartPoint = New Point(0, 1)
+                linearGradientBrush.EndPoint = New Point(1, 1)
+                linearGradientBrush.GradientStops.Add(New GradientStop(lL.ContentColorStart, 0))
+                linearGradientBrush.GradientStops.Add(New GradientStop(lL.ContentColorEnd, 1))
                 rectContentBackground.Background = linearGradientBrush
                 gBackground.Children.Add(rectContentBackground)
         End Select
@@ -464,8 +459,7 @@ Public Class MergeComponent
 
     Public Sub DrawAlignment(ByVal lL As clsLayer)
         'Get grid to align
-        Dim index As Long = lL.LayerListIndex
-        Dim grid As Grid = DirectCast(Me.ArLayerGrids(CInt(index)), Grid)
+        Dim grid As Grid = DirectCast(Me.ArLayerGrids(lL.LayerListIndex), Grid)
 
         Select Case lL.AreaAlignment
             Case clsLayer.AlignmentTypes.TopLeft
@@ -508,8 +502,7 @@ Public Class MergeComponent
 
         'Type Background
         If lTry > 10 Then
-            Dim qw As New Size(0.001, 0.001)
-            Return qw
+            Return New Size(0.001, 0.001)
         End If
 
         'Retrive Size
@@ -782,8 +775,7 @@ Public Class MergeComponent
             Dim arPieces() As String = Split(s, "|")
             v = r
             v = Me.ConvertPercent(arPieces(0), v)
-            Dim vtmp As Integer = CInt(ConvertSizeFormula(arPieces(1)))
-            v += vtmp
+            v += CInt(ConvertSizeFormula(arPieces(1)))
         Else
             v = Me.ConvertPercent(s, r)
         End If
@@ -864,7 +856,7 @@ Public Class MergeComponent
     Private Function ConvertPercent(ByVal s As String, ByVal r As Integer) As Integer
         Dim v As Integer
         Try
-            Dim b As Double = CDbl(ConvertSizeFormula(s))
+            Dim b As Double = ConvertSizeFormula(s)
             Dim cent As Double
             If b = -1 Then
                 cent = 100
@@ -924,13 +916,11 @@ Public Class MergeComponent
 
     Public Sub DrawAllSize()
 
-        Dim index As Long
         ' Requires DrawComponent to have built ArLayerGrids for the current Layers.
         For Each objL As clsLayer In Me.InfoMergeSettings.Layers
 
             'Layer
-            index = objL.LayerListIndex
-            Dim gMain As Grid = DirectCast(Me.ArLayerGrids(CInt(index)), Grid)
+            Dim gMain As Grid = DirectCast(Me.ArLayerGrids(objL.LayerListIndex), Grid)
 
             'Type Background
             If objL.LayerType = "Background" Then

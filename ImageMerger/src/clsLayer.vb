@@ -732,7 +732,7 @@ Public Class clsLayer
         IsSimpleOpacity = False
         IsExpandedOpacity = False
         Select Case OpacityType
-            Case 0
+            Case OpacityTypes.Attr
                 IsSimpleOpacity = True
             Case Else
                 IsExpandedOpacity = True
@@ -752,13 +752,13 @@ Public Class clsLayer
         ' The string comparison is exact, so "content" or any other spelling takes the Area 1
         ' branch.
         If LayerType = "Content" Then
-            If Area = 5 Then
+            If Area = AreaTypes.Custom Then
                 IsCustomSize = True
             Else
                 IsCustomSize = False
             End If
         Else
-            If Area = 1 Then
+            If Area = AreaTypes.Cover Then
                 IsCustomSize = True
             Else
                 IsCustomSize = False
