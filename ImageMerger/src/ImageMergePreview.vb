@@ -20,71 +20,71 @@ Public Class ImageMergePreview
 
 	''' <summary>InfoImageSourceProperty
 	''' </summary>
-	Public Shared ReadOnly InfoImageSourceProperty As DependencyProperty = DependencyProperty.Register("InfoImageSource", GetType(ImageSource), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoImageSourceProperty As DependencyProperty = DependencyProperty.Register("InfoImageSource", GetType(ImageSource), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoImageMergeProperty
 	''' </summary>
-	Public Shared ReadOnly InfoImageMergeProperty As DependencyProperty = DependencyProperty.Register("InfoImageMerge", GetType(ImageSource), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoImageMergeProperty As DependencyProperty = DependencyProperty.Register("InfoImageMerge", GetType(ImageSource), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoMergeAreaTypeProperty
 	''' </summary>
-	Public Shared ReadOnly InfoMergeAreaTypeProperty As DependencyProperty = DependencyProperty.Register("InfoMergeAreaType", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoMergeAreaTypeProperty As DependencyProperty = DependencyProperty.Register("InfoMergeAreaType", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoGradientTypeProperty
 	''' </summary>
-	Public Shared ReadOnly InfoGradientTypeProperty As DependencyProperty = DependencyProperty.Register("InfoGradientType", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoGradientTypeProperty As DependencyProperty = DependencyProperty.Register("InfoGradientType", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoStartIntensityProperty
 	''' </summary>
-	Public Shared ReadOnly InfoStartIntensityProperty As DependencyProperty = DependencyProperty.Register("InfoStartIntensity", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoStartIntensityProperty As DependencyProperty = DependencyProperty.Register("InfoStartIntensity", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoEndIntensityProperty
 	''' </summary>
-	Public Shared ReadOnly InfoEndIntensityProperty As DependencyProperty = DependencyProperty.Register("InfoEndIntensity", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoEndIntensityProperty As DependencyProperty = DependencyProperty.Register("InfoEndIntensity", GetType(Short), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoStartingPointProperty
 	''' </summary>
-	Public Shared ReadOnly InfoStartingPointProperty As DependencyProperty = DependencyProperty.Register("InfoStartingPoint", GetType(Point), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoStartingPointProperty As DependencyProperty = DependencyProperty.Register("InfoStartingPoint", GetType(Point), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoEndingPointProperty
 	''' </summary>
-	Public Shared ReadOnly InfoEndingPointProperty As DependencyProperty = DependencyProperty.Register("InfoEndingPoint", GetType(Point), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoEndingPointProperty As DependencyProperty = DependencyProperty.Register("InfoEndingPoint", GetType(Point), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoCustomWidthProperty
 	''' </summary>
-	Public Shared ReadOnly InfoCustomWidthProperty As DependencyProperty = DependencyProperty.Register("InfoCustomWidth", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoCustomWidthProperty As DependencyProperty = DependencyProperty.Register("InfoCustomWidth", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoCustomHeightProperty
 	''' </summary>
-	Public Shared ReadOnly InfoCustomHeightProperty As DependencyProperty = DependencyProperty.Register("InfoCustomHeight", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoCustomHeightProperty As DependencyProperty = DependencyProperty.Register("InfoCustomHeight", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoHorizontalAlignProperty
 	''' </summary>
-	Public Shared ReadOnly InfoHorizontalAlignProperty As DependencyProperty = DependencyProperty.Register("InfoHorizontalAlign", GetType(HorizontalAlignment), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoHorizontalAlignProperty As DependencyProperty = DependencyProperty.Register("InfoHorizontalAlign", GetType(HorizontalAlignment), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoVerticalAlignProperty
 	''' </summary>
-	Public Shared ReadOnly InfoVerticalAlignProperty As DependencyProperty = DependencyProperty.Register("InfoVerticalAlign", GetType(VerticalAlignment), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoVerticalAlignProperty As DependencyProperty = DependencyProperty.Register("InfoVerticalAlign", GetType(VerticalAlignment), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoHorizontalPaddingProperty
 	''' </summary>
-	Public Shared ReadOnly InfoHorizontalPaddingProperty As DependencyProperty = DependencyProperty.Register("InfoHorizontalPadding", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoHorizontalPaddingProperty As DependencyProperty = DependencyProperty.Register("InfoHorizontalPadding", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoCaptionProperty
 	''' </summary>
-	Public Shared ReadOnly InfoCaptionProperty As DependencyProperty = DependencyProperty.Register("InfoCaption", GetType(String), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoCaptionProperty As DependencyProperty = DependencyProperty.Register("InfoCaption", GetType(String), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoShowWatermarkProperty
 	''' </summary>
-	Public Shared ReadOnly InfoShowWatermarkProperty As DependencyProperty = DependencyProperty.Register("InfoShowWatermark", GetType(Boolean), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoShowWatermarkProperty As DependencyProperty = DependencyProperty.Register("InfoShowWatermark", GetType(Boolean), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoVerticalPaddingProperty
 	''' </summary>
-	Public Shared ReadOnly InfoVerticalPaddingProperty As DependencyProperty = DependencyProperty.Register("InfoVerticalPadding", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoVerticalPaddingProperty As DependencyProperty = DependencyProperty.Register("InfoVerticalPadding", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoImageSizeTypeProperty
 	''' </summary>
-	Public Shared ReadOnly InfoImageSizeTypeProperty As DependencyProperty = DependencyProperty.Register("InfoImageSizeType", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(CType(Nothing, PropertyChangedCallback)))
+	Public Shared ReadOnly InfoImageSizeTypeProperty As DependencyProperty = DependencyProperty.Register("InfoImageSizeType", GetType(Int64), GetType(ImageMergePreview), New FrameworkPropertyMetadata(Nothing))
 
 	''' <summary>InfoFileProperty
 	''' </summary>
@@ -864,7 +864,7 @@ Public Class ImageMergePreview
 	''' <summary>
 	''' Throws FormatException when the text is not valid base64.
 	''' </summary>
-	Private Function SaveImageCanvasFromStringB64(b64Str As String) As BitmapSource
+	Private Function LoadImageFromStringB64(b64Str As String) As BitmapSource
 		Dim r As Windows.Media.Imaging.BitmapSource
 
 		Dim binaryData As Byte() = Convert.FromBase64String(b64Str)
